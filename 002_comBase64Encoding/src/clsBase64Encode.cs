@@ -640,7 +640,7 @@ namespace comBase64Encoding
                     }
 
                 }
-
+                return true;
             }
             catch(Exception ex)
             {
@@ -720,6 +720,7 @@ namespace comBase64Encoding
 
                  binWriter.Close();
                  binWriter = null;
+                 return true;
             }
             catch (Exception ex)
             {
