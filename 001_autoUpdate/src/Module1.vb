@@ -1,4 +1,4 @@
-Module Module1
+Public Module Module1
     Public Function logError(ByVal errDescription As String)
         Try
             ' Parts are not zero-padded, so 9:05:03 logs as 9:5:3.
