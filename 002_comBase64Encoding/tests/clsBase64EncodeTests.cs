@@ -8,6 +8,10 @@ namespace comBase64Encoding.Tests
 {
     public class clsBase64EncodeTests
     {
+        // Bytes from 0x80 up, with their known Base64 (it holds '+' and '/').
+        static readonly byte[] HighBytes = { 0x80, 0x81, 0xFE, 0xFF, 0x7F, 0x00 };
+        const string HighBytesBase64 = "gIH+/38A";
+
         // The decoders expect the encoders' layout: the characters, then one spare element.
         static char[] WithSpare(string base64)
         {
@@ -38,13 +42,13 @@ namespace comBase64Encoding.Tests
         public void base64encode_encodes_a_files_bytes()
         {
             string file = Path.GetTempFileName();
-            File.WriteAllBytes(file, new byte[] { 0x80, 0x81, 0xFE, 0xFF, 0x7F, 0x00 });
+            File.WriteAllBytes(file, HighBytes);
             char[] chars = null;
             long count = 0;
             try
             {
                 Assert.True(new clsBase64Encode().base64encode(file, ref chars, ref count));
-                Assert.Equal("gIH+/38A", new string(chars, 0, (int)count));
+                Assert.Equal(HighBytesBase64, new string(chars, 0, (int)count));
             }
             finally
             {
@@ -74,10 +78,9 @@ namespace comBase64Encoding.Tests
             try
             {
                 coder.setDestFile4DecodedChars(file);
-                Assert.True(coder.decode(WithSpare("gIH+/38A"), ref unused));
-                var expected = new byte[] { 0x80, 0x81, 0xFE, 0xFF, 0x7F, 0x00 };
-                Assert.Equal(expected, File.ReadAllBytes(file));
-                Assert.Equal(expected, Decoded(coder));
+                Assert.True(coder.decode(WithSpare(HighBytesBase64), ref unused));
+                Assert.Equal(HighBytes, File.ReadAllBytes(file));
+                Assert.Equal(HighBytes, Decoded(coder));
             }
             finally
             {
