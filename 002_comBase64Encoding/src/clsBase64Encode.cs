@@ -600,6 +600,10 @@ namespace comBase64Encoding
             int i;
             try
             {
+                // Each decode starts empty, so getDecodedBytes and aDecodedChars hold its bytes alone.
+                i_no_of_bytes_decoded = 0;
+                arr_decoded_chars_in_bytes = null;
+                aDecodedChars = null;
                 long nos_chars = aEncodedChars.Length;
            
                 // The input is expected in the layout the encoders produce, with one spare element
@@ -619,6 +623,8 @@ namespace comBase64Encoding
                 for (i = 1; i <= nos_chars_nopad; i++)
                 {
                     char _6bit = aEncodedChars[i - 1];
+                    if (getDecEquiv(_6bit) < 0)
+                        throw new FormatException("Character " + i + " is not in the Base64 alphabet");
 
                     // Each character adds 6 bits to the pending string. A byte is emitted whenever
                     // 8 or more bits are pending, so 4 characters yield 3 bytes.
@@ -627,8 +633,6 @@ namespace comBase64Encoding
 
                     if (canGetAByte(ref bin_request, ref outbyte))
                     {
-                        // The count and buffer are instance fields that are never cleared here. A
-                        // second decode on the same instance appends after the first one's bytes.
                         i_no_of_bytes_decoded = i_no_of_bytes_decoded + 1;
                         //simple procedure used to redimension arrays
                         //contents within the array can be modified
@@ -636,6 +640,9 @@ namespace comBase64Encoding
                         Array.Resize<byte>(ref arr_decoded_chars_in_bytes, (int)i_no_of_bytes_decoded+1);
 
                         arr_decoded_chars_in_bytes[i_no_of_bytes_decoded - 1] = outbyte;
+                        // One character a byte, as base64encode2 reads them with Strings.Asc.
+                        Array.Resize<char>(ref aDecodedChars, (int)i_no_of_bytes_decoded + 1);
+                        aDecodedChars[i_no_of_bytes_decoded - 1] = Strings.Chr(outbyte);
                         outbyte = 0;
                     }
 
@@ -666,6 +673,10 @@ namespace comBase64Encoding
 
             try
             {
+                // Each decode starts empty, so getDecodedBytes and aDecodedChars hold its bytes alone.
+                i_no_of_bytes_decoded = 0;
+                arr_decoded_chars_in_bytes = null;
+                aDecodedChars = null;
                 long nos_chars = aEncodedChars.Length;
 
                 // Same layout rule as decodeChars: one spare trailing element, then up to two '='.
@@ -697,6 +708,8 @@ namespace comBase64Encoding
                  for (i = 1; i <= nos_chars_nopad; i++)
                 {
                     char _6bit = aEncodedChars[i - 1];
+                    if (getDecEquiv(_6bit) < 0)
+                        throw new FormatException("Character " + i + " is not in the Base64 alphabet");
 
                     bin_request = bin_request + convertDec26BitString(getDecEquiv(_6bit));
 
@@ -713,6 +726,9 @@ namespace comBase64Encoding
                         Array.Resize<byte>(ref arr_decoded_chars_in_bytes, (int)i_no_of_bytes_decoded+1);
 
                         arr_decoded_chars_in_bytes[i_no_of_bytes_decoded - 1] = outbyte;
+                        // One character a byte, as base64encode2 reads them with Strings.Asc.
+                        Array.Resize<char>(ref aDecodedChars, (int)i_no_of_bytes_decoded + 1);
+                        aDecodedChars[i_no_of_bytes_decoded - 1] = Strings.Chr(outbyte);
                         outbyte = 0;
                     }
 
@@ -724,6 +740,8 @@ namespace comBase64Encoding
             }
             catch (Exception ex)
             {
+                if (binWriter != null)
+                    binWriter.Close();
                 Interaction.MsgBox(ex.Message, MsgBoxStyle.OkOnly, null);
                 errDescription = ex.Message;
             }

@@ -63,8 +63,11 @@ namespace comBase64Encoding.Tests
         public void decodeChars_decodes_to_bytes_in_memory(string base64, string expected)
         {
             var coder = new clsBase64Encode();
-            char[] unused = null;
-            Assert.True(coder.decodeChars(WithSpare(base64), ref unused));
+            char[] chars = null;
+            // A second decode on the same instance hands out its own result alone.
+            Assert.True(coder.decodeChars(WithSpare("TWFu"), ref chars));
+            Assert.True(coder.decodeChars(WithSpare(base64), ref chars));
+            Assert.Equal(expected, new string(chars, 0, expected.Length));
             Assert.Equal(expected.Select(c => (byte)c), Decoded(coder));
         }
 
@@ -74,13 +77,15 @@ namespace comBase64Encoding.Tests
             string file = Path.GetTempFileName();
             File.WriteAllText(file, "older and longer content");
             var coder = new clsBase64Encode();
-            char[] unused = null;
+            char[] chars = null;
             try
             {
                 coder.setDestFile4DecodedChars(file);
-                Assert.True(coder.decode(WithSpare(HighBytesBase64), ref unused));
+                Assert.True(coder.decodeChars(WithSpare("TWFu"), ref chars));
+                Assert.True(coder.decode(WithSpare(HighBytesBase64), ref chars));
                 Assert.Equal(HighBytes, File.ReadAllBytes(file));
                 Assert.Equal(HighBytes, Decoded(coder));
+                Assert.Equal(HighBytes.Length + 1, chars.Length);
             }
             finally
             {
