@@ -34,14 +34,7 @@ namespace comBase64EncodingExample
                 case "decode-text":
                     ok = coder.decodeChars((args[1] + "\0").ToCharArray(), ref chars)
                         && coder.getDecodedBytes(ref bytes, ref count);
-                    if (ok)
-                    {
-                        // One character a byte, as base64encode2 reads them.
-                        var text = new char[count];
-                        for (int i = 0; i < count; i++)
-                            text[i] = (char)bytes[i];
-                        Console.WriteLine(new string(text));
-                    }
+                    if (ok) Console.WriteLine(new string(chars, 0, (int)count));
                     break;
                 default:
                     Console.Error.WriteLine("usage: encode FILE | encode-text TEXT | decode BASE64 OUTFILE | decode-text BASE64");
