@@ -623,12 +623,13 @@ namespace comBase64Encoding
                 for (i = 1; i <= nos_chars_nopad; i++)
                 {
                     char _6bit = aEncodedChars[i - 1];
-                    if (getDecEquiv(_6bit) < 0)
+                    int decEquiv = getDecEquiv(_6bit);
+                    if (decEquiv < 0)
                         throw new FormatException("Character " + i + " is not in the Base64 alphabet");
 
                     // Each character adds 6 bits to the pending string. A byte is emitted whenever
                     // 8 or more bits are pending, so 4 characters yield 3 bytes.
-                    bin_request = bin_request +convertDec26BitString(getDecEquiv(_6bit));
+                    bin_request = bin_request +convertDec26BitString(decEquiv);
                  
 
                     if (canGetAByte(ref bin_request, ref outbyte))
@@ -708,10 +709,11 @@ namespace comBase64Encoding
                  for (i = 1; i <= nos_chars_nopad; i++)
                 {
                     char _6bit = aEncodedChars[i - 1];
-                    if (getDecEquiv(_6bit) < 0)
+                    int decEquiv = getDecEquiv(_6bit);
+                    if (decEquiv < 0)
                         throw new FormatException("Character " + i + " is not in the Base64 alphabet");
 
-                    bin_request = bin_request + convertDec26BitString(getDecEquiv(_6bit));
+                    bin_request = bin_request + convertDec26BitString(decEquiv);
 
 
                     if (canGetAByte(ref bin_request, ref outbyte))
