@@ -1,5 +1,4 @@
 using System;
-using System.Linq;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using System.IO;
@@ -300,18 +299,15 @@ namespace comBase64Encoding
                 BinaryReader binReader = new BinaryReader(
                     System.IO.File.OpenRead(sfile));
                 byte by;
-                long i_nos_of_bytes_read = 0; ;
-                char ch;
+                long i_nos_of_bytes_read = 0;
 
                 int extra_pad_size = 0;
-                string ch_pad_size = "2";
 
                 try
                 {
                     while (true)
                     {
                         by = binReader.ReadByte();
-                        ch = Strings.Chr(by);
                         i_nos_of_bytes_read = i_nos_of_bytes_read + 1;
                         //simple procedure used to redimension arrays
                         //contents within the array can be modified
@@ -331,8 +327,6 @@ namespace comBase64Encoding
                 {
                     binReader = null;
                 }
-
-                long nos_of_bytes = i_nos_of_bytes_read;
 
                 //because we first divide by 3, without fractions
                 //the remainder will be 0,1, or 2
@@ -461,12 +455,10 @@ namespace comBase64Encoding
             {
 
            
-                byte by;
                 long i_nos_of_bytes_read = 0;
                
 
                 int extra_pad_size = 0;
-                string ch_pad_size = "2";
 
                 // Each character becomes one byte.
                 arrRead = sfile.ToCharArray();
@@ -477,7 +469,7 @@ namespace comBase64Encoding
                     //simple procedure used to redimension arrays
                     //contents within the array can be modified
                     //in this case appending a new byte
-                    Array.Resize<byte>(ref arrReadBytes, (int)_i + 1);
+                    Array.Resize<byte>(ref arrReadBytes, _i + 1);
 
                     // The checked cast throws OverflowException for any character code outside 0
                     // to 255. The catch then makes the whole encoding return false.
@@ -485,8 +477,6 @@ namespace comBase64Encoding
                     i_nos_of_bytes_read = i_nos_of_bytes_read + 1;
                 }
                
-
-                long nos_of_bytes = i_nos_of_bytes_read;
 
                 //because we first divide by 3, without fractions
                 //the remainder will be 0,1, or 2
@@ -785,8 +775,7 @@ namespace comBase64Encoding
 
                     string sBinNumberToConvert = "";
                     int i;
-                    char[] tmp_bin_array = new char[sBitsString.ToCharArray().Length + 1];
-                    tmp_bin_array = sBitsString.ToCharArray();
+                    char[] tmp_bin_array = sBitsString.ToCharArray();
 
                     for (i = 1; i <= 8; i++)
                     {
