@@ -1,6 +1,5 @@
 using System;
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System.IO;
 
 namespace comBase64Encoding
@@ -57,7 +56,7 @@ namespace comBase64Encoding
             int _i;
             for (_i = 0; _i <= (tmpchar.Length - 1); _i++)
             {
-                sBitString = sBitString + Conversions.ToString(tmpchar[_i]);
+                sBitString = sBitString + tmpchar[_i];
             }
 
             return null;
@@ -602,11 +601,11 @@ namespace comBase64Encoding
                 long nos_chars_nopad = nos_chars - 1;
             
 
-                if (aEncodedChars[(int)(nos_chars - 2)].ToString() == "=")
+                if (aEncodedChars[(int)(nos_chars - 2)] == '=')
                 {
                     nos_chars_nopad = nos_chars_nopad - 1;
 
-                    if (Conversions.ToString(aEncodedChars[(int)(nos_chars - 3)]) == "=")
+                    if (aEncodedChars[(int)(nos_chars - 3)] == '=')
                         nos_chars_nopad = nos_chars_nopad - 1;
                 }
 
@@ -673,11 +672,11 @@ namespace comBase64Encoding
                 // Same layout rule as decodeChars: one spare trailing element, then up to two '='.
                 long nos_chars_nopad = nos_chars - 1;
 
-                if (aEncodedChars[(int)(nos_chars - 2)].ToString() == "=")
+                if (aEncodedChars[(int)(nos_chars - 2)] == '=')
                 {
                     nos_chars_nopad = nos_chars_nopad - 1;
 
-                    if (Conversions.ToString(aEncodedChars[(int)(nos_chars - 3)]) == "=")
+                    if (aEncodedChars[(int)(nos_chars - 3)] == '=')
                         nos_chars_nopad = nos_chars_nopad - 1;
                 }
 
@@ -779,14 +778,14 @@ namespace comBase64Encoding
 
                     for (i = 1; i <= 8; i++)
                     {
-                        sBinNumberToConvert = sBinNumberToConvert + Conversions.ToString(tmp_bin_array[i - 1]);
+                        sBinNumberToConvert = sBinNumberToConvert + tmp_bin_array[i - 1];
                     }
                     xterByte = checked((byte)convertBinary2Decimal(sBinNumberToConvert));
                     sBitsString = "";
 
                     for (i = 9; i <= tmp_bin_array.Length; i++)
                     {
-                        sBitsString = sBitsString + Conversions.ToString(tmp_bin_array[i - 1]);
+                        sBitsString = sBitsString + tmp_bin_array[i - 1];
                     }
                     return true;
                 }
