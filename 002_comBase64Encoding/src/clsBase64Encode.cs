@@ -38,7 +38,7 @@ namespace comBase64Encoding
         /// <summary>
         /// i_bitPos is 0-based and must be inside the string, otherwise the array write throws.
         /// </summary>
-        private object bit_manipulate(int i_bitPos,
+        private void bit_manipulate(int i_bitPos,
      ref string sBitString,
       bool b_set_or_clear)
         {
@@ -58,18 +58,14 @@ namespace comBase64Encoding
             {
                 sBitString = sBitString + tmpchar[_i];
             }
-
-            return null;
         }
-        private object clearBit(int i_bitPos, ref string sBitString)
+        private void clearBit(int i_bitPos, ref string sBitString)
         {
             bit_manipulate(i_bitPos, ref sBitString, false);
-            return null;
         }
-        private object setBitOn(int i_bitPos, ref string sBitString)
+        private void setBitOn(int i_bitPos, ref string sBitString)
         {
             bit_manipulate(i_bitPos, ref sBitString, true);
-            return null;
         }
 
         /// <summary>
