@@ -579,7 +579,7 @@ namespace comBase64Encoding
                         ref char[] aDecodedChars)
         {
 
-            string bin_request = "";
+            string pending_bits = "";
 
             byte outbyte = 0;
             int i;
@@ -614,10 +614,10 @@ namespace comBase64Encoding
 
                     // Each character adds 6 bits to the pending string. A byte is emitted whenever
                     // 8 or more bits are pending, so 4 characters yield 3 bytes.
-                    bin_request = bin_request +convertDec26BitString(decEquiv);
+                    pending_bits = pending_bits +convertDec26BitString(decEquiv);
                  
 
-                    if (canGetAByte(ref bin_request, ref outbyte))
+                    if (canGetAByte(ref pending_bits, ref outbyte))
                     {
                         i_no_of_bytes_decoded = i_no_of_bytes_decoded + 1;
                         //simple procedure used to redimension arrays
@@ -651,7 +651,7 @@ namespace comBase64Encoding
                         ref char[] aDecodedChars)
         {
 
-            string bin_request = "";
+            string pending_bits = "";
 
             byte outbyte = 0;
             int i;
@@ -698,10 +698,10 @@ namespace comBase64Encoding
                     if (decEquiv < 0)
                         throw new FormatException("Character " + i + " is not in the Base64 alphabet");
 
-                    bin_request = bin_request + convertDec26BitString(decEquiv);
+                    pending_bits = pending_bits + convertDec26BitString(decEquiv);
 
 
-                    if (canGetAByte(ref bin_request, ref outbyte))
+                    if (canGetAByte(ref pending_bits, ref outbyte))
                     {
                         // The byte goes to the file and to the in-memory buffer, so
                         // getDecodedBytes sees the same data that was written.
